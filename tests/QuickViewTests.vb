@@ -1,5 +1,7 @@
 Imports System.Configuration
 Imports System.Globalization
+Imports System.Net
+Imports System.Web.Script.Serialization
 Imports Npgsql
 Imports Xunit
 
@@ -145,6 +147,24 @@ Public Class QuickViewTests
         AddChart(1, "DIRECT", -1, -1, -1)
         Assert.Equal("", MRD_MRDQuickView.LoadTodayChartinChartout())
         Assert.Equal("", MRD_MRDQuickView.LoadMothlyChartinPending())
+    End Sub
+
+    <Fact>
+    Public Sub SiteServesThePageAndItsMethods()
+        Const page = "http://127.0.0.1:8080/MRD/MRDQuickView.aspx"
+        AddChart(1, "DIRECT", 0, 0)
+        AddChart(2, "DIRECT", -1, 0)
+        Using client As New WebClient
+            Dim html = client.DownloadString(page)
+            Assert.Contains("['chartDischargeICD', 'LoadDischargeVsICD', 'typeDischarge']", html)
+            Assert.Contains("<select id=""typeDischarge"">", html)
+            Assert.Contains("PageMethods.set_path(""/MRD/MRDQuickView.aspx"")", html)
+            client.Headers(HttpRequestHeader.ContentType) = "application/json; charset=utf-8"
+            Dim answer = New JavaScriptSerializer().Deserialize(Of Dictionary(Of String, String))(client.UploadString(page & "/LoadMothlyChartinPending", "{}"))
+            Assert.StartsWith("<graph", answer("d"))
+            Assert.Contains("name='Cardiology'  value='1'", answer("d"))
+            Assert.Contains("name='Surgery'  value='1'", answer("d"))
+        End Using
     End Sub
 
     <Fact>

@@ -46,9 +46,9 @@ Namespace ASP
         <System.Diagnostics.DebuggerNonUserCode()>
         Private Sub __BuildControlContent1(ByVal __ctrl As Control)
             Dim parser As IParserAccessor = __ctrl
-            ' Static markup is read from the string resource at offset 0 for 16232 characters; the
-            ' next literal starts at 16232, so the ranges must stay contiguous.
-            parser.AddParsedSubObject(Me.CreateResourceBasedLiteralControl(0, 16232, True))
+            ' Static markup is read from the string resource at offset 0 for 1716 characters; the
+            ' next literal starts at 1716, so the ranges must stay contiguous.
+            parser.AddParsedSubObject(Me.CreateResourceBasedLiteralControl(0, 1716, True))
         End Sub
 
         <System.Diagnostics.DebuggerNonUserCode()>
@@ -70,8 +70,8 @@ Namespace ASP
         <System.Diagnostics.DebuggerNonUserCode()>
         Private Sub __BuildControl__control3(ByVal __ctrl As Control)
             Dim parser As IParserAccessor = __ctrl
-            ' 16232 + 5072 = 21304 is where this second block ends.
-            parser.AddParsedSubObject(Me.CreateResourceBasedLiteralControl(16232, 5072, True))
+            ' 1716 + 1154 = 2870 is where this second block ends.
+            parser.AddParsedSubObject(Me.CreateResourceBasedLiteralControl(1716, 1154, True))
         End Sub
 
         <System.Diagnostics.DebuggerNonUserCode()>
