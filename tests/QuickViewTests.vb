@@ -15,7 +15,7 @@ Public Class QuickViewTests
         Sql("INSERT INTO department (dpc_desc) VALUES ('Cardiology'), ('Surgery')")
     End Sub
 
-    Friend Shared Sub Sql(ByVal text As String, ParamArray values() As Object)
+    Private Shared Sub Sql(ByVal text As String, ParamArray values() As Object)
         Using connection As New NpgsqlConnection(ConfigurationManager.ConnectionStrings("MRD").ConnectionString)
             connection.Open()
             Using command As New NpgsqlCommand(text, connection)
@@ -35,7 +35,7 @@ Public Class QuickViewTests
         Return Date.Today.AddDays(offset).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
     End Function
 
-    Friend Shared Sub AddChart(ByVal dept As Integer, ByVal source As String, ByVal requested As Integer, ByVal issued As Integer?, Optional ByVal returned As Integer? = Nothing)
+    Private Shared Sub AddChart(ByVal dept As Integer, ByVal source As String, ByVal requested As Integer, ByVal issued As Integer?, Optional ByVal returned As Integer? = Nothing)
         Sql("INSERT INTO chart_request (dpc_id, req_source, requested_on, issued_on, returned_on) VALUES (@p0, @p1, @p2, @p3, @p4)", dept, source, Day(requested), Day(issued), Day(returned))
     End Sub
 
@@ -51,10 +51,11 @@ Public Class QuickViewTests
     Public Sub TodayCountsChartsTakenOutAndReturned()
         AddChart(1, "DIRECT", -1, 0, 0)
         AddChart(1, "DIRECT", 0, 0)
+        AddChart(2, "DIRECT", 0, 0)
         AddChart(2, "ADMISSION", -2, -1, 0)
         AddChart(2, "ADMISSION", -2, -1)
         Dim xml = MRD_MRDQuickView.LoadTodayChartinChartout()
-        Assert.Contains("name='Chart out'  value='2'", xml)
+        Assert.Contains("name='Chart out'  value='3'", xml)
         Assert.Contains("name='Chart in'  value='2'", xml)
     End Sub
 
@@ -168,10 +169,14 @@ Public Class QuickViewTests
     End Sub
 
     <Fact>
-    Public Sub TypedMethodsNeedTheType()
+    Public Sub TypedMethodsNeedAKnownType()
+        AddChart(1, "DIRECT", -1, -1)
+        AddVisit(0, 0, "I10")
         Dim none As New Dictionary(Of String, String)
         Assert.Throws(Of KeyNotFoundException)(Function() MRD_MRDQuickView.LoadYesterDaychartinPending(none))
         Assert.Throws(Of KeyNotFoundException)(Function() MRD_MRDQuickView.LoadVisitVsICD(none))
         Assert.Throws(Of KeyNotFoundException)(Function() MRD_MRDQuickView.LoadDischargeVsICD(none))
+        Assert.Equal("", MRD_MRDQuickView.LoadYesterDaychartinPending(Typed("TODAY")))
+        Assert.Equal("", MRD_MRDQuickView.LoadVisitVsICD(Typed("YESTER")))
     End Sub
 End Class
