@@ -120,9 +120,9 @@ Partial Class MRD_MRDQuickView
         If Not IsNothing(ds) AndAlso ds.Rows.Count > 0 Then
             _SbVal.Append("<graph xAxisName='" + Date.Today.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) + "' yAxisName='Count'>")
             For Each row As DataRow In ds.Rows
-                ' One bar per department row; dpc_desc goes into a single-quoted attribute as it
-                ' stands, so it must hold no quote or angle bracket.
-                _SbVal.Append("<set color='008ee4' name='" & row("dpc_desc") & "'  value='" & row("cnt") & "' toolText='' showName='0' />")
+                ' One bar per department row; dpc_desc is escaped for XML, as it may hold a quote, an
+                ' ampersand or an angle bracket.
+                _SbVal.Append("<set color='008ee4' name='" & System.Security.SecurityElement.Escape(row("dpc_desc")) & "'  value='" & row("cnt") & "' toolText='' showName='0' />")
             Next
             _SbVal.Append("</graph>")
         End If

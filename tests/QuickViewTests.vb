@@ -126,9 +126,12 @@ Public Class QuickViewTests
         AddChart(1, "ADMISSION", -1, 0)
         AddChart(2, "DIRECT", 0, 0)
         AddChart(2, "DIRECT", -1, -1)
+        Sql("INSERT INTO department (dpc_desc) VALUES ('Women''s Health')")
+        AddChart(3, "DIRECT", 0, 0)
         Dim xml = MRD_MRDQuickView.LoadMothlyChartinPending()
         Assert.Contains("name='Cardiology'  value='2'", xml)
         Assert.Contains("name='Surgery'  value='1'", xml)
+        Assert.Contains("Women's Health", XElement.Parse(xml).Elements("set").Select(Function(s) s.@name))
     End Sub
 
     <Fact>
